@@ -149,7 +149,7 @@ Partial Class FormMain
         Me.KeyPreview = True
         Me.MinimumSize = New System.Drawing.Size(540, 420)
         Me.Name = "FormMain"
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "KI4Browser"
         Me.StatusStrip.ResumeLayout(False)
         Me.StatusStrip.PerformLayout()
