@@ -88,7 +88,7 @@ Public Class AssemblyAnalyse
                 ' priority lines.
                 Select Case oChan.GetType.FullName
                     Case "System.Runtime.Remoting.Channels.Tcp.TcpChannel"
-                        sbInfo.AppendLine(GetNameValueInfo("- IsSecured", CType(oChan, System.Runtime.Remoting.Channels.Tcp.TcpChannel).IsSecured))
+                        sbInfo.AppendLine(GetNameValueInfo("- IsSecured", CObj(oChan).IsSecured))
 
                         ' Channel data is listed only when it exists. A ChannelDataStore shows one
                         ' line per URI, for example "- URI(0)". Other data uses its ToString.
@@ -103,7 +103,7 @@ Public Class AssemblyAnalyse
                         End If
 
                     Case "System.Runtime.Remoting.Channels.Tcp.TcpServerChannel"
-                        sbInfo.AppendLine(GetNameValueInfo("- IsSecured", CType(oChan, System.Runtime.Remoting.Channels.Tcp.TcpServerChannel).IsSecured))
+                        sbInfo.AppendLine(GetNameValueInfo("- IsSecured", CObj(oChan).IsSecured))
                         If CType(oChan, System.Runtime.Remoting.Channels.Tcp.TcpServerChannel).ChannelData Is Nothing = False Then
                             Select Case CType(oChan, System.Runtime.Remoting.Channels.Tcp.TcpServerChannel).ChannelData.GetType.ToString
                                 Case "System.Runtime.Remoting.Channels.ChannelDataStore"
