@@ -40,7 +40,7 @@ Friend Class Ui
         oThread.SetApartmentState(ApartmentState.STA)
         oThread.Start()
         Assert.True(oThread.Join(60000), "The UI thread did not end.")
-        If oError IsNot Nothing Then Throw New Exception(oError.Message, oError)
+        If oError IsNot Nothing Then Throw New Exception(oError.ToString(), oError)
     End Sub
 
     Private Shared Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
@@ -76,9 +76,10 @@ Friend Class Ui
         Return New Uri(sFile).AbsoluteUri
     End Function
 
-    ''' <summary>Lets oTarget (a control or tool strip item) see a key go up, as when the user types it.</summary>
-    Public Shared Sub KeyUp(ByVal oTarget As Object, ByVal lKey As Keys)
-        oTarget.GetType().GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oTarget, New Object() {New KeyEventArgs(lKey)})
+    ''' <summary>Raises an event of oTarget (a control or tool strip item) as a user's key or mouse does,
+    ''' by its On… method, e.g. OnKeyUp.</summary>
+    Public Shared Sub Raise(ByVal oTarget As Object, ByVal sOnEvent As String, ByVal oArgs As EventArgs)
+        oTarget.GetType().GetMethod(sOnEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {oArgs.GetType()}, Nothing).Invoke(oTarget, New Object() {oArgs})
     End Sub
 
     Public Shared Function Args(ByVal ParamArray aArgs() As String) As List(Of String)
