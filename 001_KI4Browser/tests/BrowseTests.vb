@@ -1,9 +1,5 @@
 Public Class BrowseTests
 
-    Private Shared Function Selected(ByVal f As FormMain) As BrowserTabPage
-        Return DirectCast(f.TabControlBrowser.SelectedTab, BrowserTabPage)
-    End Function
-
     <Fact>
     Public Sub BrowseOpensTheUrlInTheTabOfItsConfigAndType()
         Ui.Run(Sub()
@@ -11,20 +7,20 @@ Public Class BrowseTests
                    Dim sA As String = Ui.Page("a.html", "A", "<p>a</p>")
                    Dim sB As String = Ui.Page("b.html", "B", "<p>b</p><p>b</p>")
                    f.RunCommand(Ui.Args("-b", sA, "contact"))
-                   Assert.Equal(BrowserTabType.ActViewContact, Selected(f).TabType)
-                   Assert.Equal("config", Selected(f).Text)
+                   Assert.Equal(BrowserTabType.ActViewContact, Ui.Selected(f).TabType)
+                   Assert.Equal("config", Ui.Selected(f).Text)
                    Assert.Equal(sA, f.tsTextBoxAddress.Text)
                    Assert.Equal("5", f.tsLabelSecurityZone.Text)
 
                    f.RunCommand(Ui.Args("-browse", sB, "Contact"))
                    Assert.Equal(1, f.TabControlBrowser.TabCount)
-                   Assert.Equal(sB, Selected(f).Browser.Url.ToString())
+                   Assert.Equal(sB, Ui.Selected(f).Browser.Url.ToString())
                    Assert.Equal("6", f.tsLabelSecurityZone.Text)
 
                    f.RunCommand(Ui.Args("-b", sA))
                    Assert.Equal(2, f.TabControlBrowser.TabCount)
-                   Assert.Equal(BrowserTabType.Standard, Selected(f).TabType)
-                   Assert.Equal(sA, Selected(f).Browser.Url.ToString())
+                   Assert.Equal(BrowserTabType.Standard, Ui.Selected(f).TabType)
+                   Assert.Equal(sA, Ui.Selected(f).Browser.Url.ToString())
                    Assert.Empty(Ui.Boxes)
                End Sub)
     End Sub
@@ -40,8 +36,8 @@ Public Class BrowseTests
                        {"GroupDetailView", BrowserTabType.ActViewGroup}, {"Opportunity", BrowserTabType.ActViewOpportunity},
                        {"opportunitydetailview", BrowserTabType.ActViewOpportunity}, {"contacts", BrowserTabType.Standard}}
                        f.RunCommand(Ui.Args("-b", sA, oCase.Key))
-                       Assert.Equal(oCase.Value, Selected(f).TabType)
-                       Assert.Equal(oCase.Value + 1, Selected(f).ImageIndex)
+                       Assert.Equal(oCase.Value, Ui.Selected(f).TabType)
+                       Assert.Equal(oCase.Value + 1, Ui.Selected(f).ImageIndex)
                    Next
                    Assert.Equal(5, f.TabControlBrowser.TabCount)
                End Sub)
@@ -52,14 +48,14 @@ Public Class BrowseTests
         Ui.Run(Sub()
                    Dim f As FormMain = Ui.Open()
                    f.RunCommand(Ui.Args("kundeninfo://config/Kontakt"))
-                   Assert.Equal("Kontakt", Selected(f).Name)
+                   Assert.Equal("Kontakt", Ui.Selected(f).Name)
                    Assert.Equal("kundeninfo://config/Kontakt", f.tsTextBoxAddress.Text)
                    f.RunCommand(Ui.Args("KundenInfo://rubrik/Kunden/config/kontakt"))
                    Assert.Equal(1, f.TabControlBrowser.TabCount)
                    Assert.Equal("kundeninfo://rubrik/Kunden/config/kontakt", f.tsTextBoxAddress.Text)
                    f.RunCommand(Ui.Args("kundeninfo://config/Kontakt", "contact"))
                    Assert.Equal(2, f.TabControlBrowser.TabCount)
-                   Assert.Equal(BrowserTabType.ActViewContact, Selected(f).TabType)
+                   Assert.Equal(BrowserTabType.ActViewContact, Ui.Selected(f).TabType)
                    f.RunCommand(Ui.Args("kundeninfo://config/Firma", "company", "more"))
                    Assert.Equal(2, f.TabControlBrowser.TabCount)
                    Assert.Empty(Ui.Boxes)
@@ -72,7 +68,7 @@ Public Class BrowseTests
                    Dim f As FormMain = Ui.Open()
                    Dim sA As String = Ui.Page("r.html", "R", "")
                    f.RunCommand(Ui.Args("-b", sA))
-                   Dim oTab As BrowserTabPage = Selected(f)
+                   Dim oTab As BrowserTabPage = Ui.Selected(f)
                    f.RunCommand(Ui.Args("-b", "kundeninfo://config/Zwei"))
 
                    Ui.Page("r.html", "R", "<p>1</p>")

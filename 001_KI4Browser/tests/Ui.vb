@@ -82,6 +82,10 @@ Friend Class Ui
         oTarget.GetType().GetMethod(sOnEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {oArgs.GetType()}, Nothing).Invoke(oTarget, New Object() {oArgs})
     End Sub
 
+    Public Shared Function Selected(ByVal f As FormMain) As BrowserTabPage
+        Return DirectCast(f.TabControlBrowser.SelectedTab, BrowserTabPage)
+    End Function
+
     Public Shared Function Args(ByVal ParamArray aArgs() As String) As List(Of String)
         Return aArgs.ToList()
     End Function

@@ -3,10 +3,6 @@ Imports System.Runtime.Remoting.Channels.Tcp
 
 Public Class WindowTests
 
-    Private Shared Function Selected(ByVal f As FormMain) As BrowserTabPage
-        Return DirectCast(f.TabControlBrowser.SelectedTab, BrowserTabPage)
-    End Function
-
     <Fact>
     Public Sub AddressBarOpensAnEditedAddressAndReloadsTheSameOne()
         Ui.Run(Sub()
@@ -20,7 +16,7 @@ Public Class WindowTests
                    f.tsTextBoxAddress.Text = sB
                    Assert.Equal("Wechseln zu " & sB, f.tsButtonRefresh.Text)
                    Ui.Raise(f.tsTextBoxAddress, "OnKeyUp", New KeyEventArgs(Keys.Enter))
-                   Assert.Equal(sB, Selected(f).Browser.Url.ToString())
+                   Assert.Equal(sB, Ui.Selected(f).Browser.Url.ToString())
                    Assert.Equal("5", f.tsLabelSecurityZone.Text)
 
                    Ui.Page("x.html", "X", "<p>x</p><p>y</p>")
@@ -30,7 +26,7 @@ Public Class WindowTests
 
                    f.tsTextBoxAddress.Text = sA
                    Ui.Raise(f, "OnKeyUp", New KeyEventArgs(Keys.F5))
-                   Assert.Equal(sA, Selected(f).Browser.Url.ToString())
+                   Assert.Equal(sA, Ui.Selected(f).Browser.Url.ToString())
                    Assert.Equal("4", f.tsLabelSecurityZone.Text)
                    Assert.Equal(1, f.TabControlBrowser.TabCount)
                End Sub)
@@ -54,7 +50,7 @@ Public Class WindowTests
                    For Each sEvent As String In New String() {"OnMouseMove", "OnMouseDown", "OnMouseUp"}
                        Ui.Raise(f.StatusStrip, sEvent, New MouseEventArgs(MouseButtons.Left, 1, oAt.X, oAt.Y, 0))
                    Next
-                   Dim sBody As String = Selected(f).Browser.Document.Body.InnerHtml
+                   Dim sBody As String = Ui.Selected(f).Browser.Document.Body.InnerHtml
                    Assert.StartsWith("<table><tr><td>Assembly Calling</td><td>", sBody)
                    Assert.Contains("ChannelServices</td><td>", sBody)
                End Sub)
@@ -68,10 +64,10 @@ Public Class WindowTests
                    Dim sA As String = Ui.Page("c.html", "C", "")
                    f.RunCommand(Ui.Args("-b", sA, "contact"))
                    Assert.Equal("ACTRemote", f.tsLabelACTRemote.Text)
-                   Assert.Equal("ACTRemoteIECom.ACTApp", Selected(f).Browser.ObjectForScripting.GetType().FullName)
+                   Assert.Equal("ACTRemoteIECom.ACTApp", Ui.Selected(f).Browser.ObjectForScripting.GetType().FullName)
                    f.RunCommand(Ui.Args("-b", sA))
                    Assert.Equal(String.Empty, f.tsLabelACTRemote.Text)
-                   Assert.Null(Selected(f).Browser.ObjectForScripting)
+                   Assert.Null(Ui.Selected(f).Browser.ObjectForScripting)
                    Assert.Empty(Ui.Boxes)
 
                    File.Move(sAssembly, sAssembly & ".away")
