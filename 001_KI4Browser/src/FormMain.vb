@@ -171,9 +171,10 @@ Partial Public Class FormMain
 
                 If m_oCurrentBrowser.IsBusy Then
                     m_oError.SetError(My.Resources.msgBrowserXStoppedRespondingAndWasThereForClosed, oNewTabPage.Text)
-                    Me.TabControlBrowser.TabPages.RemoveAt(Me.TabControlBrowser.SelectedIndex)
+                    ' Cleared first: the removal selects another tab, whose browser becomes the current one.
                     m_oCurrentTabPage = Nothing
                     m_oCurrentBrowser = Nothing
+                    Me.TabControlBrowser.TabPages.RemoveAt(Me.TabControlBrowser.SelectedIndex)
                     Exit Function
                 End If
             End If
@@ -229,7 +230,7 @@ Partial Public Class FormMain
 
     Private Sub ValidateControls()
         ' While the form is hidden, the toolbar and status bar are not updated. When the form is
-        ' visible, m_oCurrentBrowser and its Document must be set.
+        ' visible, m_oCurrentBrowser must be set; the element count waits for its Document.
         If Me.Visible = False Then
             Exit Sub
         End If
@@ -241,7 +242,7 @@ Partial Public Class FormMain
         Me.tsButtonRefresh.Image = My.Resources.imgBrowserTabRefresh
         Me.tsButtonRefresh.Text = String.Format(My.Resources.msgRefreshWithF5, Me.tsTextBoxAddress.Text)
 
-        Me.tsLabelSecurityZone.Text = m_oCurrentBrowser.Document.All.Count.ToString
+        If m_oCurrentBrowser.Document IsNot Nothing Then Me.tsLabelSecurityZone.Text = m_oCurrentBrowser.Document.All.Count.ToString
         Me.tsLabelReadyState.Text = m_oCurrentBrowser.ReadyState.ToString
         Me.tsTextBoxAddress.Enabled = Not (m_oCurrentBrowser.IsBusy)
 
@@ -394,7 +395,7 @@ Partial Public Class FormMain
         If m_oCurrentBrowser Is Nothing = False Then
             ' The comparison is case-sensitive: identical text refreshes the page, while any
             ' difference navigates to the typed address.
-            If String.Compare(Me.tsTextBoxAddress.Text, m_oCurrentBrowser.Url.ToString, False) = 0 Then
+            If m_oCurrentBrowser.Url IsNot Nothing AndAlso String.Compare(Me.tsTextBoxAddress.Text, m_oCurrentBrowser.Url.ToString, False) = 0 Then
                 m_oCurrentBrowser.Refresh()
             Else
                 Browse(Me.tsTextBoxAddress.Text, BrowserTabType.Standard)
@@ -448,7 +449,10 @@ Partial Public Class FormMain
         ' A click on any status item replaces the page body with a table. Each tab character
         ' starts a new cell and each CRLF starts a new row, so "A", tab, "B", CRLF, "C" gives two
         ' rows.
-        m_oCurrentBrowser.Document.Body.InnerHtml = "<table><tr><td>" & AssemblyAnalyse.GetAssemblyInfo().Replace(Chr(9), "</td><td>").Replace(vbCrLf, "</td></tr><tr><td>") & "</td></tr></table>"
+        ' Without a tab or its document there is no page to show the table in.
+        If m_oCurrentBrowser IsNot Nothing AndAlso m_oCurrentBrowser.Document IsNot Nothing Then
+            m_oCurrentBrowser.Document.Body.InnerHtml = "<table><tr><td>" & AssemblyAnalyse.GetAssemblyInfo().Replace(Chr(9), "</td><td>").Replace(vbCrLf, "</td></tr><tr><td>") & "</td></tr></table>"
+        End If
     End Sub
 
     Public Sub CreateMyTCPChannel()

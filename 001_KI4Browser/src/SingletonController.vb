@@ -136,7 +136,7 @@ Imports System.Windows.Forms
             If Application.OpenForms.Item(0).InvokeRequired Then
                 Application.OpenForms(0).BeginInvoke(New StringArrayDelegate(AddressOf BrowseFirstInstance), New Object() {aValue})
             Else
-                DirectCast(Application.OpenForms(Application.OpenForms.Count - 1), FormMain).RunCommand(getArrayAsList(aValue))
+                ModuleMain.frmMain.RunCommand(getArrayAsList(aValue))
             End If
         End If
     End Sub

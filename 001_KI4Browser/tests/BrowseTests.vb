@@ -66,9 +66,21 @@ Public Class BrowseTests
     Public Sub ReloadPageReloadsTheMatchingTabWhenItIsSelected()
         Ui.Run(Sub()
                    Dim f As FormMain = Ui.Open()
-                   Dim sA As String = Ui.Page("r.html", "R", "")
+                   Dim sA As String = Ui.Page("r.html", "R", "<p>0</p>")
                    f.RunCommand(Ui.Args("-b", sA))
                    Dim oTab As BrowserTabPage = Ui.Selected(f)
+                   ' A tab whose browser has no engine stays busy: it is closed, and the tab left selected still reloads.
+                   Environment.SetEnvironmentVariable("MONO_BROWSER_ENGINE", Nothing)
+                   Try
+                       f.RunCommand(Ui.Args("-b", sA, "group"))
+                   Finally
+                       Environment.SetEnvironmentVariable("MONO_BROWSER_ENGINE", "webkit")
+                   End Try
+                   Assert.Contains("Der Browser 'config' reagiert nicht mehr und wurde deshalb geschlossen.", Ui.Boxes)
+                   Ui.Boxes.Clear()
+                   Ui.Page("r.html", "R", "")
+                   f.RunCommand(Ui.Args("-r", sA))
+                   Assert.Equal("4", f.tsLabelSecurityZone.Text)
                    f.RunCommand(Ui.Args("-b", "kundeninfo://config/Zwei"))
 
                    Ui.Page("r.html", "R", "<p>1</p>")

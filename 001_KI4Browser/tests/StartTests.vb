@@ -15,8 +15,11 @@ Public Class StartTests
                Sub(f)
                    oSeen = f.Bounds
                    oArea = Screen.FromControl(f).WorkingArea
-                   ' A second start without arguments hands an empty list over.
-                   f.RunCommand(Ui.Args())
+                   ' A second start without arguments hands an empty list over, also while another window is open.
+                   Dim oOther As New Form()
+                   oOther.Show()
+                   SingletonController.BrowseFirstInstance(New String() {})
+                   oOther.Close()
                    lTabType = DirectCast(f.TabControlBrowser.SelectedTab, BrowserTabPage).TabType
                    f.Left = 40
                    f.Close()

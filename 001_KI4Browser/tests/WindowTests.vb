@@ -38,6 +38,8 @@ Public Class WindowTests
                    Dim f As FormMain = Ui.Open()
                    Dim sA As String = Ui.Page("s.html", "S", "<p>s</p><p>t</p>")
                    Dim sMissing As String = New Uri(Path.Combine(Ui.Folder, "missing.html")).AbsoluteUri
+                   ClickStatusBar(f, f.tsLabelStatus)
+                   Assert.Equal(0, f.TabControlBrowser.TabCount)
                    f.RunCommand(Ui.Args("-b", sA))
                    f.RunCommand(Ui.Args("-b", sMissing, "group"))
                    Assert.Equal(New String() {sMissing, "0", "Complete"}, New String() {f.tsTextBoxAddress.Text, f.tsLabelSecurityZone.Text, f.tsLabelReadyState.Text})
@@ -46,14 +48,18 @@ Public Class WindowTests
                    f.TabControlBrowser.SelectedIndex = 0
                    Assert.Equal(New String() {sA, "6", "Complete", "Done"}, New String() {f.tsTextBoxAddress.Text, f.tsLabelSecurityZone.Text, f.tsLabelReadyState.Text, f.tsLabelStatus.Text})
 
-                   Dim oAt As Drawing.Point = f.tsLabelReadyState.Bounds.Location + New Drawing.Size(2, 2)
-                   For Each sEvent As String In New String() {"OnMouseMove", "OnMouseDown", "OnMouseUp"}
-                       Ui.Raise(f.StatusStrip, sEvent, New MouseEventArgs(MouseButtons.Left, 1, oAt.X, oAt.Y, 0))
-                   Next
+                   ClickStatusBar(f, f.tsLabelReadyState)
                    Dim sBody As String = Ui.Selected(f).Browser.Document.Body.InnerHtml
                    Assert.StartsWith("<table><tr><td>Assembly Calling</td><td>", sBody)
                    Assert.Contains("ChannelServices</td><td>", sBody)
                End Sub)
+    End Sub
+
+    Private Shared Sub ClickStatusBar(ByVal f As FormMain, ByVal oItem As ToolStripItem)
+        Dim oAt As Drawing.Point = oItem.Bounds.Location + New Drawing.Size(2, 2)
+        For Each sEvent As String In New String() {"OnMouseMove", "OnMouseDown", "OnMouseUp"}
+            Ui.Raise(f.StatusStrip, sEvent, New MouseEventArgs(MouseButtons.Left, 1, oAt.X, oAt.Y, 0))
+        Next
     End Sub
 
     <Fact>
