@@ -157,7 +157,7 @@ Public Class AssemblyAnalyse
 
         Dim sbInfo As New StringBuilder
 
-        Dim oPermission As System.Security.CodeAccessPermission
+        Dim oPermission As Object
         Dim SecurityZones As ArrayList = Nothing
         Dim IdentityPermissions As ArrayList = Nothing
         Dim SecurityZone As System.Security.SecurityZone

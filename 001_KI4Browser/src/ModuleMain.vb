@@ -67,12 +67,14 @@ Module ModuleMain
             End Try
 
             'Now update the configuration and store that thing
-            With g_oConfiguration.FormMain
-                .Top = frmMain.Top
-                .Left = frmMain.Left
-                .Width = frmMain.Width
-                .Height = frmMain.Height
-            End With
+            If Not frmMain Is Nothing Then
+                With g_oConfiguration.FormMain
+                    .Top = frmMain.Top
+                    .Left = frmMain.Left
+                    .Width = frmMain.Width
+                    .Height = frmMain.Height
+                End With
+            End If
 
             'The g_oConfiguration contains the current frmMain's location
             g_oConfiguration.Save(sFile)

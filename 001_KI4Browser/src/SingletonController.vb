@@ -218,8 +218,9 @@ Imports System.Windows.Forms
         Dim sKey As String = "RemotingURL"
 
         Try
-            Dim oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sPath)
-            oKey.SetValue(sKey, sURL)
+            Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(sPath)
+                oKey.SetValue(sKey, sURL)
+            End Using
 
         Catch exp As Exception
             MsgBox(String.Format("Es konnte nicht der Wert '{0}' in der Registry unter 'HKCU\{1}\{2}' gesetzt werden.", sURL, sPath, sKey) + vbCrLf + exp.Message, MsgBoxStyle.Information)
@@ -232,10 +233,11 @@ Imports System.Windows.Forms
         Dim sPath As String = String.Format("SOFTWARE\Jalnelia-Solsanor\Remoting\{0}", "KI4Browser")
         Dim sKey As String = "RemotingURL"
 
-        Dim oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sPath)
-        If Not oKey Is Nothing Then
-            Return CStr(oKey.GetValue(sKey, String.Empty))
-        End If
+        Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sPath)
+            If Not oKey Is Nothing Then
+                Return CStr(oKey.GetValue(sKey, String.Empty))
+            End If
+        End Using
         Return String.Empty
     End Function
 
