@@ -366,11 +366,13 @@ Module ModMain
 		Dim InstallKey As RegistryKey
 
 		InstallKey = Registry.LocalMachine.OpenSubKey(ACTSubkey)
-		If Not InstallKey Is Nothing Then
-			Return CType(InstallKey.GetValue(ACTValue, ""), String)
-		Else
-			Return ""
-		End If
+		Using InstallKey
+			If Not InstallKey Is Nothing Then
+				Return CType(InstallKey.GetValue(ACTValue, ""), String)
+			Else
+				Return ""
+			End If
+		End Using
 
 	End Function
 
