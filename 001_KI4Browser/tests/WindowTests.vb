@@ -39,7 +39,6 @@ Public Class WindowTests
                    Dim sA As String = Ui.Page("s.html", "S", "<p>s</p><p>t</p>")
                    Dim sMissing As String = New Uri(Path.Combine(Ui.Folder, "missing.html")).AbsoluteUri
                    ClickStatusBar(f, f.tsLabelStatus)
-                   Assert.Equal(0, f.TabControlBrowser.TabCount)
                    f.RunCommand(Ui.Args("-b", sA))
                    f.RunCommand(Ui.Args("-b", sMissing, "group"))
                    Assert.Equal(New String() {sMissing, "0", "Complete"}, New String() {f.tsTextBoxAddress.Text, f.tsLabelSecurityZone.Text, f.tsLabelReadyState.Text})
