@@ -378,8 +378,8 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub tsTextBoxAddress_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tsTextBoxAddress.KeyUp
-        ' Key code 13 is Enter. Typed addresses always open as a Standard tab.
-        If e.KeyValue = 13 Then
+        ' Typed addresses always open as a Standard tab.
+        If e.KeyCode = Keys.Enter Then
             Browse(Me.tsTextBoxAddress.Text, BrowserTabType.Standard)
         End If
     End Sub
@@ -451,7 +451,7 @@ Partial Public Class FormMain
         ' rows.
         ' Without a tab or its document there is no page to show the table in.
         If m_oCurrentBrowser IsNot Nothing AndAlso m_oCurrentBrowser.Document IsNot Nothing Then
-            m_oCurrentBrowser.Document.Body.InnerHtml = "<table><tr><td>" & AssemblyAnalyse.GetAssemblyInfo().Replace(Chr(9), "</td><td>").Replace(vbCrLf, "</td></tr><tr><td>") & "</td></tr></table>"
+            m_oCurrentBrowser.Document.Body.InnerHtml = "<table><tr><td>" & AssemblyAnalyse.GetAssemblyInfo().Replace(vbTab, "</td><td>").Replace(vbCrLf, "</td></tr><tr><td>") & "</td></tr></table>"
         End If
     End Sub
 
