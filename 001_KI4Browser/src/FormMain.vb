@@ -445,7 +445,6 @@ Partial Public Class FormMain
 
     Private Sub StatusStrip_ItemClicked(ByVal sender As Object, _
                                         ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles StatusStrip.ItemClicked
-        Dim oAssemblyAnalyse As AssemblyAnalyse = New AssemblyAnalyse()
         ' A click on any status item replaces the page body with a table. Each tab character
         ' starts a new cell and each CRLF starts a new row, so "A", tab, "B", CRLF, "C" gives two
         ' rows.

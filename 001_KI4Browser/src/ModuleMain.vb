@@ -90,11 +90,6 @@ Module ModuleMain
     End Sub
 
     Public Sub myReceive(ByVal Args() As String)
-        Dim s As String = String.Empty
-        If Not Args Is Nothing AndAlso Args.Length > 0 Then
-            s = Args(0)
-        End If
-
         'Show the first instance of this program.
         SingletonController.ShowFirstInstance()
 

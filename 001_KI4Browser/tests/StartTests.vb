@@ -20,7 +20,7 @@ Public Class StartTests
                    oOther.Show()
                    SingletonController.BrowseFirstInstance(New String() {})
                    oOther.Close()
-                   lTabType = DirectCast(f.TabControlBrowser.SelectedTab, BrowserTabPage).TabType
+                   lTabType = Ui.Selected(f).TabType
                    f.Left = 40
                    f.Close()
                End Sub)

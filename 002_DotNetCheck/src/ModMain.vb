@@ -288,7 +288,6 @@ Module ModMain
 				Return 1
 			End Try
 		Else
-			xmlDoc = New XmlDocument()
 			xmlNodeParent = xmlDoc.CreateElement("configuration")
 			xmlDoc.AppendChild(xmlNodeParent)
 		End If
